@@ -4,6 +4,7 @@ Imports System.Web.UI.HtmlControls
 Namespace ASP
     Public Class emr_dynamicpagesummary_aspx
         Inherits Global.EMR_DynamicPageSummary
+        Implements System.Web.SessionState.IRequiresSessionState
 
         Private Shared __initialized As Boolean
         Private Shared __stringResource As Object
