@@ -40,8 +40,7 @@ Partial Public Class EMR_DynamicPageSummary
 
             DivData.InnerHtml = sbHtml.ToString()
         Catch ex As Exception
-            Dim GF1 As New GenFunction
-            GF1.AddToLogFile("Method : " + System.Reflection.MethodBase.GetCurrentMethod().Name + " , Exception: " + ex.Message + " Exception Path : " + System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
+            GF.AddToLogFile("Method : " + System.Reflection.MethodBase.GetCurrentMethod().Name + " , Exception: " + ex.Message + " Exception Path : " + System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
 
         End Try
 
