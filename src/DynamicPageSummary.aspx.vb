@@ -28,11 +28,11 @@ Partial Public Class EMR_DynamicPageSummary
                 Mode = "OP"
             End If
 
-            Dim HtmlGenericControl As HtmlGenericControl = objEMRIPDynamicPageDisplayBLL.GetHTMLDataForDynamicDisplay(Request("VisitNo"), Mode, txtVisitDate, DoCode, "", "", Request("OpnKey"), "")
-            If IsNothing(HtmlGenericControl) = False Then
+            Dim ctlDynamicDisplay As HtmlGenericControl = objEMRIPDynamicPageDisplayBLL.GetHTMLDataForDynamicDisplay(Request("VisitNo"), Mode, txtVisitDate, DoCode, "", "", Request("OpnKey"), "")
+            If IsNothing(ctlDynamicDisplay) = False Then
                 Dim stw As StringWriter = New StringWriter()
                 Dim htmlW As HtmlTextWriter = New HtmlTextWriter(stw)
-                HtmlGenericControl.RenderControl(htmlW)
+                ctlDynamicDisplay.RenderControl(htmlW)
                 If stw.ToString().Length > 11 Then
                 End If
                 sbHtml.AppendLine(stw.ToString())
