@@ -15,20 +15,20 @@ Partial Public Class EMR_DynamicPageSummary
         Dim objEMRIPDynamicPageDisplayBLL As New EMRIPDynamicPageDisplayBLL
         Dim Mode As String
         Dim DoCode As String = ""
-        Dim txtVisitDate As Date
+        Dim dtVisitDate As Date
         Dim GF As New GenFunction
         Dim sbHtml As New System.Text.StringBuilder
         Try
             If IsNothing(Request.QueryString("DoCode")) = False Then DoCode = Request.QueryString("DoCode")
             If Request("HoCode") <> "" Then Session("HoCode") = Request("HoCode")
-            GF.ConvertToDate(Request("VisitDate"), txtVisitDate, "dd/MM/yyyy")
+            GF.ConvertToDate(Request("VisitDate"), dtVisitDate, "dd/MM/yyyy")
             If IsNothing(Request("Mode")) = False Then
                 Mode = Request("Mode")
             Else
                 Mode = "OP"
             End If
 
-            Dim ctlDynamicDisplay As HtmlGenericControl = objEMRIPDynamicPageDisplayBLL.GetHTMLDataForDynamicDisplay(Request("VisitNo"), Mode, txtVisitDate, DoCode, "", "", Request("OpnKey"), "")
+            Dim ctlDynamicDisplay As HtmlGenericControl = objEMRIPDynamicPageDisplayBLL.GetHTMLDataForDynamicDisplay(Request("VisitNo"), Mode, dtVisitDate, DoCode, "", "", Request("OpnKey"), "")
             If IsNothing(ctlDynamicDisplay) = False Then
                 Dim stw As StringWriter = New StringWriter()
                 Dim htmlW As HtmlTextWriter = New HtmlTextWriter(stw)
